@@ -396,8 +396,8 @@ Partial Class MainForm
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(821, 361)
-        Me.Controls.Add(Me.panel1)
         Me.Controls.Add(Me.noSensorsLabel)
+        Me.Controls.Add(Me.panel1)
         Me.Controls.Add(Me.splitter1)
         Me.Controls.Add(buttonPanel)
         Me.MinimumSize = New System.Drawing.Size(800, 400)

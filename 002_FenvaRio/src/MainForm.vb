@@ -556,11 +556,11 @@ Public Partial Class MainForm
         DetectSensors()
     End Sub
 
-    Private Sub OnPressureUnitsChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnPressureUnitsChanged(ByVal sender As Object, ByVal e As EventArgs) Handles pressureUnitsComboBox.SelectedIndexChanged
         pressureColumnHeader.Text = $"Pressure {pressureUnitsComboBox.Text}"
     End Sub
 
-    Private Sub OnTemperatureUnitsChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnTemperatureUnitsChanged(ByVal sender As Object, ByVal e As EventArgs) Handles temperatureUnitsComboBox.SelectedIndexChanged
         temperatureColumnHeader.Text = $"Temperature {temperatureUnitsComboBox.Text}"
     End Sub
 
