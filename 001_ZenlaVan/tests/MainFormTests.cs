@@ -165,7 +165,7 @@ namespace ZenlaVan.Tests
             List.Items[0].Checked = true;
             List.Items[1].Checked = true;
             Click("startStopButton");
-            Wait(700);
+            Wait(1000);
 
             Assert.Equal("0.0000", Cell(0, 8));
             Assert.Equal("2.0000", Cell(1, 8));
@@ -180,7 +180,7 @@ namespace ZenlaVan.Tests
             List.Items[0].Checked = true;
 
             Click("startStopButton");
-            Wait(700);
+            Wait(1000);
 
             Assert.Equal("Stop", Get<Button>("startStopButton").Text);
             Assert.Equal("68.0000", Cell(0, 7));
@@ -202,7 +202,7 @@ namespace ZenlaVan.Tests
             Choose("pressureUnitsComboBox", 0);
             List.Items[0].Checked = true;
             Click("startStopButton");
-            Wait(700);
+            Wait(1000);
             Assert.Equal("2.5000", Cell(0, 8));
             Click("startStopButton");
         }

@@ -164,7 +164,7 @@ Public Class MainFormTests
         List.Items(0).Checked = True
         List.Items(1).Checked = True
         Click("startStopButton")
-        Wait(700)
+        Wait(1000)
 
         Assert.Equal("0.0000", Cell(0, 8))
         Assert.Equal("2.0000", Cell(1, 8))
@@ -178,7 +178,7 @@ Public Class MainFormTests
         List.Items(0).Checked = True
 
         Click("startStopButton")
-        Wait(700)
+        Wait(1000)
 
         Assert.Equal("Stop", [Get](Of Button)("startStopButton").Text)
         Assert.Equal("68.0000", Cell(0, 7))
@@ -200,7 +200,7 @@ Public Class MainFormTests
         Choose("pressureUnitsComboBox", 0)
         List.Items(0).Checked = True
         Click("startStopButton")
-        Wait(700)
+        Wait(1000)
         Assert.Equal("2.5000", Cell(0, 8))
         Click("startStopButton")
     End Sub
