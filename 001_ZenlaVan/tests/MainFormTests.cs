@@ -123,6 +123,9 @@ namespace ZenlaVan.Tests
             Assert.True(Get<Label>("noSensorsLabel").Visible);
             Assert.Equal("No slow sensors were detected", Get<Label>("noSensorsLabel").Text);
 
+            File.WriteAllText(_file, "99999999999, B1, 0, 1, 2019-04-12, 2024-01-15, 0, 20\n");
+            Assert.Equal("Unable to detect sensors (-1)", Message(() => Click("findSensorsButton")));
+
             File.Delete(_file);
             Assert.Equal("Unable to detect sensors (-1)", Message(() => Click("findSensorsButton")));
         }

@@ -125,6 +125,9 @@ Public Class MainFormTests
         ' the label lies over the list
         Assert.True(_form.Controls.GetChildIndex([Get](Of Label)("noSensorsLabel")) < _form.Controls.GetChildIndex([Get](Of Panel)("panel1")))
 
+        File.WriteAllText(_file, "99999999999, B1, 0, 1, 2019-04-12, 2024-01-15, 0, 20" & vbLf)
+        Assert.Equal("Unable to detect sensors (-1)", Message(Sub() Click("findSensorsButton")))
+
         File.Delete(_file)
         Assert.Equal("Unable to detect sensors (-1)", Message(Sub() Click("findSensorsButton")))
     End Sub

@@ -90,7 +90,7 @@ public static class API
                 });
             }
         }
-        catch (Exception e) when (e is IOException || e is UnauthorizedAccessException || e is FormatException || e is IndexOutOfRangeException)
+        catch (Exception e) when (e is IOException || e is UnauthorizedAccessException || e is FormatException || e is OverflowException || e is IndexOutOfRangeException)
         {
             return _unreadableSensorsFile;
         }
