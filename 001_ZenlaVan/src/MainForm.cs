@@ -589,7 +589,7 @@ namespace ZenlaVan
             // Starts at ok, so the result is false only if the last call made failed; a failed
             // release, select or differential call breaks the loop, so its code is the one
             // returned.
-            var returnCode = 0;
+            var returnCode = _ok;
             var sensorUsed = 0;  // 1 for used, 0 for not used
             foreach (ListViewItem item in sensorsListView.Items)
             {

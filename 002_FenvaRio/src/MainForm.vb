@@ -504,7 +504,7 @@ Public Partial Class MainForm
 
         DisableUserInterface()
 
-        Dim result As Integer = 0
+        Dim result As Integer = _ok
         Dim inUse As Integer = 0
 
         For Each item As ListViewItem In sensorsListView.Items
