@@ -43,24 +43,24 @@ Public Partial Class MainForm
         InitializeComponent()
 
         ' Report the API version
-        Dim reportName As Byte() = New Byte(31) {}
-        API.GetAPIVersion(reportName, 32)
+        Dim buffer As Byte() = New Byte(31) {}
+        API.GetAPIVersion(buffer, 32)
         ' All 32 bytes are decoded, so any unused bytes the call leaves end up in the label text.
-        APIVersionValue.Text = Encoding.UTF7.GetString(reportName)
+        APIVersionValue.Text = Encoding.UTF7.GetString(buffer)
 
         ' Initialise the drop down lists...
         For unit As Integer = 0 To 9
             ' Allow the units to be selected
-            API.GetPressureUnits(unit, reportName, 32)
+            API.GetPressureUnits(unit, buffer, 32)
             ' The combo position is later passed to the API as the unit code, so items must stay
             ' in loop order with none sorted or removed.
-            pressureUnitsComboBox.Items.Add(Encoding.UTF7.GetString(reportName))
+            pressureUnitsComboBox.Items.Add(Encoding.UTF7.GetString(buffer))
         Next
 
         For unit As Integer = 0 To 2
             ' Allow the units to be selected
-            API.GetTemperatureUnits(unit, reportName, 32)
-            temperatureUnitsComboBox.Items.Add(Encoding.UTF7.GetString(reportName))
+            API.GetTemperatureUnits(unit, buffer, 32)
+            temperatureUnitsComboBox.Items.Add(Encoding.UTF7.GetString(buffer))
         Next
 
         ' The handler is attached before SelectedIndex is set below, so the change from -1 to 0
@@ -145,20 +145,20 @@ Public Partial Class MainForm
                 End If
 
                 Dim fullScalePressure As Single = 0
-                Dim manufactureDate As Long = 0
-                Dim calibrationDate As Long = 0
+                Dim manufactureDateInTicks As Long = 0
+                Dim calibrationDateInTicks As Long = 0
 
                 ' Get the pressure range information
                 result = API.GetPressureRange(sensorIndex, fullScalePressure)
 
                 ' Get the manufacture date
                 If result = _ok Then
-                    result = API.GetManufactureDate(sensorIndex, manufactureDate)
+                    result = API.GetManufactureDate(sensorIndex, manufactureDateInTicks)
                 End If
 
                 ' Get the last recalibration date
                 If result = _ok Then
-                    result = API.GetCalibrationDate(sensorIndex, calibrationDate)
+                    result = API.GetCalibrationDate(sensorIndex, calibrationDateInTicks)
                 End If
 
                 ' The three calls are chained: the first failure skips the rest and the sensor is
@@ -181,8 +181,8 @@ Public Partial Class MainForm
                 Dim range As String = $"{fullScalePressure} bar"
                 ' The long values are taken as .NET ticks of 100 ns since 1 Jan 0001, so a zero
                 ' date shows as "01 Jan 01 00:00".
-                Dim manufactureDate1 As New DateTime(manufactureDate)
-                Dim calibrationDate1 As New DateTime(calibrationDate)
+                Dim manufactureDate As New DateTime(manufactureDateInTicks)
+                Dim calibrationDate As New DateTime(calibrationDateInTicks)
 
                 ' The item text is SubItems(0) under the check box column. The nine adds that
                 ' follow fill indices 1 to 9.
@@ -191,8 +191,8 @@ Public Partial Class MainForm
                 item.SubItems.Add(portName)
                 item.SubItems.Add(serialNo)
                 item.SubItems.Add(range)
-                item.SubItems.Add(manufactureDate1.ToString(_dateFormat))
-                item.SubItems.Add(calibrationDate1.ToString(_dateFormat))
+                item.SubItems.Add(manufactureDate.ToString(_dateFormat))
+                item.SubItems.Add(calibrationDate.ToString(_dateFormat))
                 item.SubItems.Add("-")
                 item.SubItems.Add("-")
                 item.SubItems.Add("-")
