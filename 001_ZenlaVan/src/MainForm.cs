@@ -179,7 +179,7 @@ namespace ZenlaVan
                                 if (sensorType == selectedType)
                                 {
                                     // if ok then add the sensors to the list
-                                    var serialNumber = (sensorNumber + 1).ToString();
+                                    var sensorNumberText = (sensorNumber + 1).ToString();
                                     var comPort = string.Format("COM{0}", portNumber);
                                     var deviceID = Encoding.ASCII.GetString(buffer);
                                     var rangeString = string.Format("{0} bar", pressureRange);
@@ -192,7 +192,7 @@ namespace ZenlaVan
                                     // the sensor number added next lands at SubItems[1], which
                                     // every other method parses back.
                                     var item = new ListViewItem(string.Empty);
-                                    item.SubItems.Add(serialNumber);
+                                    item.SubItems.Add(sensorNumberText);
                                     item.SubItems.Add(comPort);
                                     item.SubItems.Add(deviceID);
                                     item.SubItems.Add(rangeString);
