@@ -85,7 +85,7 @@ Public Partial Class MainForm
     ''' <summary>
     ''' This releases all sensors when the form closes.
     ''' </summary>
-    Private Shared Sub OnFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Overloads Sub OnFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         API.CleanUp()
     End Sub
 
