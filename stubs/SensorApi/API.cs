@@ -76,17 +76,17 @@ public static class API
             foreach (var line in File.ReadAllLines(path))
             {
                 if (line.Trim().Length == 0 || line.TrimStart().StartsWith("#")) continue;
-                var f = line.Split(',');
+                var fields = line.Split(',');
                 found.Add(new Sensor
                 {
-                    Port = int.Parse(f[0]),
-                    Serial = f[1].Trim(),
-                    Type = int.Parse(f[2]),
-                    Range = float.Parse(f[3], CultureInfo.InvariantCulture),
-                    Manufactured = DateTime.ParseExact(f[4].Trim(), "yyyy-MM-dd", CultureInfo.InvariantCulture).Ticks,
-                    Calibrated = DateTime.ParseExact(f[5].Trim(), "yyyy-MM-dd", CultureInfo.InvariantCulture).Ticks,
-                    Pressure = double.Parse(f[6], CultureInfo.InvariantCulture),
-                    Temperature = double.Parse(f[7], CultureInfo.InvariantCulture),
+                    Port = int.Parse(fields[0]),
+                    Serial = fields[1].Trim(),
+                    Type = int.Parse(fields[2]),
+                    Range = float.Parse(fields[3], CultureInfo.InvariantCulture),
+                    Manufactured = DateTime.ParseExact(fields[4].Trim(), "yyyy-MM-dd", CultureInfo.InvariantCulture).Ticks,
+                    Calibrated = DateTime.ParseExact(fields[5].Trim(), "yyyy-MM-dd", CultureInfo.InvariantCulture).Ticks,
+                    Pressure = double.Parse(fields[6], CultureInfo.InvariantCulture),
+                    Temperature = double.Parse(fields[7], CultureInfo.InvariantCulture),
                 });
             }
         }
