@@ -126,7 +126,7 @@ Public Partial Class MainForm
             Dim sensorCount As Integer = 0
             Dim result As Integer = API.FindSensors(sensorCount)
             If result <> _ok Then
-                MessageBox.Show($"Unable to detect sensors ({result})", "Could not continue", MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                MessageBox.Show($"Unable to detect sensors ({result})", "Could not continue", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return
             End If
 
@@ -140,7 +140,7 @@ Public Partial Class MainForm
                 Dim serialNumber As Byte() = New Byte(31) {}
                 result = API.GetSensorInfoEx(sensorIndex, port, serialNumber, 32, actualType)
                 If result <> _ok Then
-                    MessageBox.Show($"Unable to get sensor information for sensor {sensorIndex + 1} ({result})", "Could not continue", MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                    MessageBox.Show($"Unable to get sensor information for sensor {sensorIndex + 1} ({result})", "Could not continue", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Continue For
                 End If
 
@@ -164,7 +164,7 @@ Public Partial Class MainForm
                 ' The three calls are chained: the first failure skips the rest and the sensor is
                 ' not listed.
                 If result <> _ok Then
-                    MessageBox.Show($"Unable to get pressure range for sensor {sensorIndex + 1} ({result})", "Could not continue", MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                    MessageBox.Show($"Unable to get pressure range for sensor {sensorIndex + 1} ({result})", "Could not continue", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Continue For
                 End If
 
